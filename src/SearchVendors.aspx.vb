@@ -216,14 +216,14 @@ Public Class Inventory_SearchVendors
         Dim data_row As Integer = 0
 
         Dim strHtml As New StringBuilder
-        strHtml.Append("<table class=""adminlist"" cellspacing""1"">")
+        strHtml.Append("<table class=""adminlist"" cellspacing=""1"">")
         strHtml.Append("<thead>")
         strHtml.Append("<tr style=""height:30px;"">")
         strHtml.Append("<th style=""width:5%;"">#</th>")
         strHtml.Append("<th nowrap=""nowrap"" style=""width:20%;"">VendorCode</th>")
         strHtml.Append(" <th nowrap=""nowrap"">VendorName</th>")
         strHtml.Append("</tr>")
-        strHtml.Append("<thead>")
+        strHtml.Append("</thead>")
         strHtml.Append("<tbody>")
 
         Dim listVendor As New List(Of ListVendorDetail_Data)
