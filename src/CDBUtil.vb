@@ -17,5 +17,22 @@ Namespace POSMySQL.POSControl
             End Using
             Return dt
         End Function
+
+        ' Runs the SQL with its parameters and adds an item a row to the list; False with the message in strError on a database error.
+        Public Function ReadInto(Of T)(ByVal strSQL As String, ByVal objCnn As MySqlConnection, ByVal list As List(Of T), ByVal toItem As Func(Of MySqlDataReader, T), ByRef strError As String, ByVal ParamArray params() As MySqlParameter) As Boolean
+            Try
+                Dim cmd As New MySqlCommand(strSQL, objCnn)
+                cmd.Parameters.AddRange(params)
+                Using reader As MySqlDataReader = cmd.ExecuteReader()
+                    While reader.Read()
+                        list.Add(toItem(reader))
+                    End While
+                End Using
+                Return True
+            Catch ex As MySqlException
+                strError = ex.Message
+                Return False
+            End Try
+        End Function
     End Class
 End Namespace

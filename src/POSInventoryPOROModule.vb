@@ -14,24 +14,17 @@ Namespace POSInventoryPOROModule
     End Class
 
     Public Class POSInventoryPOROModule
+        Private objDB As POSMySQL.POSControl.CDBUtil
         Private objCnn As MySqlConnection
 
         Public Sub New(ByVal objDB As POSMySQL.POSControl.CDBUtil, ByVal objCnn As MySqlConnection, ByVal staffID As Integer, ByVal invID As Integer, ByVal langID As Integer)
+            Me.objDB = objDB
             Me.objCnn = objCnn
         End Sub
 
         Public Function Vendor_ListVendorGroup(ByVal list As List(Of ListVendorGroup_Data), ByRef strError As String) As Boolean
-            Try
-                Using reader As MySqlDataReader = New MySqlCommand("select vendorgroupid, vendorgroupname from vendorgroup order by vendorgroupname", objCnn).ExecuteReader()
-                    While reader.Read()
-                        list.Add(New ListVendorGroup_Data With {.VendorGroupID = reader.GetInt32(0), .VendorGroupName = reader.GetString(1)})
-                    End While
-                End Using
-                Return True
-            Catch ex As MySqlException
-                strError = ex.Message
-                Return False
-            End Try
+            Return objDB.ReadInto("select vendorgroupid, vendorgroupname from vendorgroup order by vendorgroupname", objCnn, list,
+                                  Function(r) New ListVendorGroup_Data With {.VendorGroupID = r.GetInt32(0), .VendorGroupName = r.GetString(1)}, strError)
         End Function
 
         ' Group 0 lists every group of the shop.
@@ -48,19 +41,8 @@ Namespace POSInventoryPOROModule
         End Function
 
         Private Function ListVendors(ByVal where As String, ByVal list As List(Of ListVendorDetail_Data), ByRef strError As String, ByVal ParamArray params() As MySqlParameter) As Boolean
-            Try
-                Dim cmd As New MySqlCommand("select v.vendorid, v.vendorgroupid, v.vendorcode, v.vendorname from vendors v inner join vendorgroup g on g.vendorgroupid=v.vendorgroupid where " & where & " order by v.vendorcode", objCnn)
-                cmd.Parameters.AddRange(params)
-                Using reader As MySqlDataReader = cmd.ExecuteReader()
-                    While reader.Read()
-                        list.Add(New ListVendorDetail_Data With {.VendorID = reader.GetInt32(0), .VendorGroupID = reader.GetInt32(1), .VendorCode = reader.GetString(2), .VendorName = reader.GetString(3)})
-                    End While
-                End Using
-                Return True
-            Catch ex As MySqlException
-                strError = ex.Message
-                Return False
-            End Try
+            Return objDB.ReadInto("select v.vendorid, v.vendorgroupid, v.vendorcode, v.vendorname from vendors v inner join vendorgroup g on g.vendorgroupid=v.vendorgroupid where " & where & " order by v.vendorcode", objCnn, list,
+                                  Function(r) New ListVendorDetail_Data With {.VendorID = r.GetInt32(0), .VendorGroupID = r.GetInt32(1), .VendorCode = r.GetString(2), .VendorName = r.GetString(3)}, strError, params)
         End Function
     End Class
 End Namespace

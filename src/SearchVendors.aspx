@@ -17,7 +17,7 @@
             <asp:TextBox ID="txtVendorCode" runat="server" AutoPostBack="true" /><br />
             <asp:Label ID="lb4" runat="server" Text="Vendor group" />
             <asp:DropDownList ID="ddlVendorGroup" runat="server" AutoPostBack="true" />
-            <button id="btnAddMultiMaterials" runat="server" type="button" onclick="window.close();">Close</button>
+            <button id="btnAddMultiMaterials" runat="server" type="button" visible="false"></button>
         </div>
         <asp:Label ID="msgResponse" runat="server" />
         <div id="responseText" runat="server"></div>
