@@ -78,8 +78,8 @@ Public Class Inventory_SearchVendors
         objShopList = New List(Of Shop_Data)
         Shops.InventoryDefault(objDB, objCnn, staffRoleID, objShopList, strError)
 
-        InvId = CInt(Request.QueryString("InvenID"))
-        If (Request.QueryString("InvenID") = 1) Then
+        If (IsNumeric(Request.QueryString("InvenID"))) Then : InvId = CInt(Request.QueryString("InvenID")) : End If
+        If (InvId = 1) Then
             headHQOrBranch = 0
         Else
             headHQOrBranch = 1
