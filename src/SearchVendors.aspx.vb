@@ -227,7 +227,7 @@ Public Class Inventory_SearchVendors
         strHtml.Append("<tbody>")
 
         Dim listVendor As New List(Of ListVendorDetail_Data)
-        Dim dtVendorGroup As New DataTable
+        Dim dtVendorGroup As DataTable
         Dim shopID As Integer
 
         dtVendorGroup = objDB.List("select * from vendorgroup where vendorgroupid=" & vendorGroupID, objCnn)
@@ -250,19 +250,19 @@ Public Class Inventory_SearchVendors
 
         If listVendor.Count > 0 Then
             total_rows = listVendor.Count
-            total_pages = CInt(String.Format("{0:N}", Math.Ceiling((total_rows / page_rows))))
+            total_pages = CInt(Math.Ceiling(total_rows / page_rows))
 
             If (view > total_pages) Then
                 view = total_pages
-                start_index = (total_pages - 1) * CInt(page_rows)
+                start_index = (total_pages - 1) * page_rows
             Else
-                start_index = (view - 1) * CInt(page_rows)
+                start_index = (view - 1) * page_rows
             End If
 
             If view = total_pages Then
-                last_index = CInt(total_rows) - 1
+                last_index = total_rows - 1
             Else
-                last_index = start_index + (CInt(page_rows) - 1)
+                last_index = start_index + (page_rows - 1)
             End If
 
             For i As Integer = start_index To last_index
@@ -277,8 +277,8 @@ Public Class Inventory_SearchVendors
                 strHtml.Append("<td style=""text-align:center;"">" & (i + 1) & "</td>")
 
                 Dim selectUrl As String = urlHref & "&DocumentID=" & HttpUtility.UrlEncode(Request.QueryString("DocumentID")) & "&DocumentShopID=" & HttpUtility.UrlEncode(Request.QueryString("DocumentShopID")) & "&vendorID=" & HttpUtility.UrlEncode(CStr(listVendor(i).VendorID)) & "&vendorGroupID=" & HttpUtility.UrlEncode(CStr(listVendor(i).VendorGroupID))
-                strHtml.Append("<td><a href=""#"" onclick=""" & HttpUtility.HtmlAttributeEncode("javascript:window.parent.opener.document.location.href='" & HttpUtility.JavaScriptStringEncode(selectUrl) & "';window.close();") & """>" & HttpUtility.HtmlEncode(CStr(listVendor(i).VendorCode)) & "</a></td>")
-                strHtml.Append("<td>" & HttpUtility.HtmlEncode(CStr(listVendor(i).VendorName)) & "</td>")
+                strHtml.Append("<td><a href=""#"" onclick=""" & HttpUtility.HtmlAttributeEncode("javascript:window.parent.opener.document.location.href='" & HttpUtility.JavaScriptStringEncode(selectUrl) & "';window.close();") & """>" & HttpUtility.HtmlEncode(listVendor(i).VendorCode) & "</a></td>")
+                strHtml.Append("<td>" & HttpUtility.HtmlEncode(listVendor(i).VendorName) & "</td>")
 
                 strHtml.Append("</tr>")
             Next
